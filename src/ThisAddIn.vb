@@ -226,6 +226,27 @@ Partial Public NotInheritable Class ThisAddIn
     End Sub
 
     ''' <summary>
+    ''' Lists the product's add-in with Word from where it is installed now, from Addins\ or else
+    ''' Templates\, in place of any entry of the same name left from an older folder or drive
+    ''' letter. It is installed (loaded) only when the product's LoadBehavior is 3.
+    ''' </summary>
+    Private Sub LoadAddins()
+        Dim AddinFile As String = String.Concat(ProductFiles, "Addins\", ProductAddin)
+        If Not File.Exists(AddinFile) Then AddinFile = String.Concat(ProductFiles, "Templates\", ProductAddin)
+        RemoveAddins()
+        WordAddin = wApp.AddIns.Add(AddinFile, LoadBehavior = 3)
+    End Sub
+
+    ''' <summary>
+    ''' Deletes every entry named ProductAddin from Word's add-in list.
+    ''' </summary>
+    Private Sub RemoveAddins()
+        For ndx As Integer = wApp.AddIns.Count To 1 Step -1
+            If wApp.AddIns(ndx).Name = ProductAddin Then wApp.AddIns(ndx).Delete()
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Copies master collections and support files from the install folder into the user's
     ''' MasterPath, then applies version updates for the current product. It returns False without
     ''' doing anything unless ProductMasters is 3 and MasterPath is set. It uses fields that
