@@ -509,7 +509,7 @@ Partial Public NotInheritable Class ThisAddIn
                             FileIO.FileSystem.RenameFile(String.Concat(IconPath, "\LGPro Icons.xlsx"), NewName)
                         End If
                         'Copy from Master to User Store
-                        FileIO.FileSystem.CopyFile(String.Concat(ProductFiles, "Master\Support\LGPro Icons.xlsx"), String.Concat(IconPath, "\LGPro Icons.xlsx"))
+                        FileIO.FileSystem.CopyFile(String.Concat(ProductFiles, "MASTER\Support\LGPro Icons.xlsx"), String.Concat(IconPath, "\LGPro Icons.xlsx"))
                     End If
 SupportUpdated:
                     'Update all custom collections to have the most current UI files
