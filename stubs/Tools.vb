@@ -88,7 +88,10 @@ Namespace Microsoft.Office.Tools
         End Sub
     End Class
 
-    Public Class CustomTaskPaneCollection
+    ''' <summary>
+    ''' What the add-in's task pane and smart tag collections share: initialization and Dispose.
+    ''' </summary>
+    Public MustInherit Class HostCollection
         Inherits ComponentModel.Component
 
         Public Sub BeginInit()
@@ -98,14 +101,12 @@ Namespace Microsoft.Office.Tools
         End Sub
     End Class
 
+    Public Class CustomTaskPaneCollection
+        Inherits HostCollection
+    End Class
+
     Public Class SmartTagCollection
-        Inherits ComponentModel.Component
-
-        Public Sub BeginInit()
-        End Sub
-
-        Public Sub EndInit()
-        End Sub
+        Inherits HostCollection
     End Class
 
 End Namespace
