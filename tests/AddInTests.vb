@@ -9,15 +9,20 @@ Imports Xunit
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Each test starts with no publisher keys, no user files and no install. The README's test
+''' Each test starts and ends with no publisher keys, no user files and no install. The README's test
 ''' command points HOME and MONO_REGISTRY_PATH at temporary folders.
 ''' </summary>
 Public MustInherit Class AddInTests
+    Implements IDisposable
     Protected Shared ReadOnly AppData As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
     Protected Shared ReadOnly Profile As String = Environment.GetFolderPath(Environment.SpecialFolder.UserProfile)
     Protected ReadOnly Word As New Application()
 
     Protected Sub New()
+        Dispose()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
         Registry.LocalMachine.DeleteSubKeyTree("Software\CyvoZa", False)
         Registry.CurrentUser.DeleteSubKeyTree("Software\CyvoZa", False)
         For Each folder In {AppData & "/CyvoZa", Profile & "/Documents", "/CyvoZa"}
