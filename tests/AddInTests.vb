@@ -82,4 +82,8 @@ Public MustInherit Class AddInTests
     Protected Shared Function UserValue(name As String, Optional key As String = "") As Object
         Return Registry.GetValue("HKEY_CURRENT_USER\Software\CyvoZa" & key, name, Nothing)
     End Function
+
+    Protected Shared Sub SetUserValue(name As String, value As String, Optional key As String = "")
+        Registry.SetValue("HKEY_CURRENT_USER\Software\CyvoZa" & key, name, value)
+    End Sub
 End Class

@@ -33,18 +33,14 @@ Public Class ProductFilesTests
         Return "\" & product.ToLower() & "\7.0"
     End Function
 
-    Private Shared Sub SetAppVersion(product As String, version As String)
-        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\CyvoZa" & ProductKey(product), "AppVersion", version)
-    End Sub
-
     <Fact>
     Public Sub MasterAndOnlinePathsDefaultAndAreKept()
         Install("Other Tool")
         Start()
         Assert.Equal(AppData & "\CyvoZa\other tool\7.0\", UserValue("DORLETOR_MasterPath", ProductKey("Other Tool")))
         Assert.Equal("\CyvoZa\other tool\7.0\QLM\Release\", UserValue("DORLETOR_OnlinePath", ProductKey("Other Tool")))
-        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\CyvoZa" & ProductKey("Other Tool"), "DORLETOR_MasterPath", "/mine/")
-        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\CyvoZa" & ProductKey("Other Tool"), "DORLETOR_OnlinePath", "/online/")
+        SetUserValue("DORLETOR_MasterPath", "/mine/", ProductKey("Other Tool"))
+        SetUserValue("DORLETOR_OnlinePath", "/online/", ProductKey("Other Tool"))
         Start()
         Assert.Equal("/mine/", UserValue("DORLETOR_MasterPath", ProductKey("Other Tool")))
         Assert.Equal("/online/", UserValue("DORLETOR_OnlinePath", ProductKey("Other Tool")))
@@ -85,7 +81,7 @@ Public Class ProductFilesTests
         For Each folder In {"Elegant", "Modern", "Narrow", "Old Custom/UI", "Custom B"}
             Write(prior & folder & "/Prior.txt", "prior")
         Next
-        SetAppVersion("LeaderGuide Pro", "7.1")
+        SetUserValue("AppVersion", "7.1", ProductKey("LeaderGuide Pro"))
         LoadProductFiles(Start(), "LeaderGuide Pro")
 
         Dim user = UserMaster("LeaderGuide Pro")
@@ -115,7 +111,7 @@ Public Class ProductFilesTests
         Write(user & "../Support/LGPro Icons.xlsx", "old")
         Write(user & "../Support/LGPro Icons7_1.xlsx", "older")
         Write(user & "Custom A/UI/LGPro_RI_Vis.ini", "[Content Blocks]" & vbLf & "ClkBundle1=False")
-        SetAppVersion("LeaderGuide Pro", "7.1")
+        SetUserValue("AppVersion", "7.1", ProductKey("LeaderGuide Pro"))
         Dim addIn = Start()
         LoadProductFiles(addIn, "LeaderGuide Pro")
 
@@ -157,7 +153,7 @@ Public Class ProductFilesTests
     <Fact>
     Public Sub LearningDesignToolStartsItsIdCollectionFromDefault()
         Install("Learning Design Tool")
-        SetAppVersion("Learning Design Tool", "7.1")
+        SetUserValue("AppVersion", "7.1", ProductKey("Learning Design Tool"))
         LoadProductFiles(Start(), "Learning Design Tool")
         Assert.Equal("new", File.ReadAllText(UserMaster("Learning Design Tool") & "ID/Version.txt"))
         Assert.Equal(1, UserValue("zConvert", ProductKey("Learning Design Tool")))
@@ -172,7 +168,7 @@ Public Class ProductFilesTests
             Write(prior & name, "old")
         Next
         Write(prior & "Mine.txt", "mine")
-        SetAppVersion("Learning Design Tool", "7.1")
+        SetUserValue("AppVersion", "7.1", ProductKey("Learning Design Tool"))
         LoadProductFiles(Start(), "Learning Design Tool")
 
         Dim id = UserMaster("Learning Design Tool") & "ID/"
@@ -190,7 +186,7 @@ Public Class ProductFilesTests
             Write(user & "Default/" & name, "new")
             Write(user & "ID/" & name, "old")
         Next
-        SetAppVersion("Learning Design Tool", "7.1")
+        SetUserValue("AppVersion", "7.1", ProductKey("Learning Design Tool"))
         LoadProductFiles(Start(), "Learning Design Tool")
 
         Assert.All(SharedFiles, Sub(name) Assert.Equal("new", File.ReadAllText(user & "ID/" & name)))

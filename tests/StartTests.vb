@@ -43,8 +43,8 @@ Public Class StartTests
     <Fact>
     Public Sub UserFoldersAlreadySetAreKept()
         Registry.LocalMachine.CreateSubKey("Software\CyvoZa\Add-in Manager Word").Close()
-        Registry.SetValue("HKEY_CURRENT_USER\Software\CyvoZa", "zPath", "/mine/docs")
-        Registry.SetValue("HKEY_CURRENT_USER\Software\CyvoZa", "zUserTemplates", "/mine/templates\")
+        SetUserValue("zPath", "/mine/docs")
+        SetUserValue("zUserTemplates", "/mine/templates\")
         Start()
         Assert.Equal("/mine/docs", UserValue("zPath"))
         Assert.Equal("/mine/templates\", UserValue("zUserTemplates"))
