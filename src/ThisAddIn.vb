@@ -267,6 +267,7 @@ Partial Public NotInheritable Class ThisAddIn
         ' With errors skipped, a failed copy leaves that target missing and execution continues
         ' with the next step.
         On Error Resume Next
+        PriorPath = String.Empty
 
         If LoadMasters <> 3 Then Return False
         If String.IsNullOrEmpty(CStr(My.Computer.Registry.GetValue(HKEY_CU_Path, "DORLETOR_MasterPath", vbNullString))) Then Return False
@@ -412,9 +413,8 @@ Partial Public NotInheritable Class ThisAddIn
                         ' the current collection, then copy the fresh master.
                         My.Computer.FileSystem.RenameDirectory(NewPrefFilePath & My.Resources.Collection_Default, My.Resources.cMsg_Old & My.Resources.Collection_Default & " " & My.Resources.cMsg_Copy)
                         FileIO.FileSystem.CopyDirectory(String.Concat(ProductFiles, "MASTER\", My.Resources.Collection_Default), DefaultCollection)
-                        PriorPath = UserAppData & Publisher & "\" & ProductName & "\" & ProductPriorMajor & "\MASTER\"
                         NewPrefFile = DefaultCollection & gPrefFile
-                        OldPrefFile = PriorPath & My.Resources.cMsg_Old & My.Resources.Collection_Default & " " & My.Resources.cMsg_Copy & "\" & gPrefFile
+                        OldPrefFile = NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Default & " " & My.Resources.cMsg_Copy & "\" & gPrefFile
                         TransferPriorPreferences(OldPrefFile, NewPrefFile)
                     End If
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Elegant")

@@ -101,12 +101,14 @@ Public Class ProductFilesTests
     <Fact>
     Public Sub LeaderGuideProNewMinorVersionRefreshesWhatTheUpdateNames()
         Dim master = Install("LeaderGuide Pro", "7.2")
-        Write(master & "ApplicationUpdate.ini", "[7.2]" & vbLf & String.Join(vbLf, Collections.Select(Function(name) name & "=" & (name = "Elegant"))) &
+        Write(master & "ApplicationUpdate.ini", "[7.2]" & vbLf & String.Join(vbLf, Collections.Select(Function(name) name & "=" & (name = "Elegant" Or name = "Default"))) &
               vbLf & "Support=True" & vbLf & "Custom=True")
+        Write(master & "Default/zLGPpref.ini", "[Pref]" & vbLf & "Borders=Thin")
         Dim user = UserMaster("LeaderGuide Pro")
-        For Each name In {"Elegant", "Modern", "Old Elegant Copy"}
+        For Each name In {"Default", "Elegant", "Modern", "Old Elegant Copy"}
             Write(user & name & "/Version.txt", "old")
         Next
+        Write(user & "Default/zLGPpref.ini", "[Pref]" & vbLf & "Borders=Thick")
         Write(user & "Old Elegant Copy/Older.txt")
         Write(user & "../Support/LGPro Icons.xlsx", "old")
         Write(user & "../Support/LGPro Icons7_1.xlsx", "older")
@@ -115,6 +117,9 @@ Public Class ProductFilesTests
         Dim addIn = Start()
         LoadProductFiles(addIn, "LeaderGuide Pro")
 
+        Assert.Equal("new", File.ReadAllText(user & "Default/Version.txt"))
+        Assert.Equal("old", File.ReadAllText(user & "Old Default Copy/Version.txt"))
+        Assert.Equal("Thick", Ini(user & "Default/zLGPpref.ini", "Pref", "Borders"))
         Assert.Equal("new", File.ReadAllText(user & "Elegant/Version.txt"))
         Assert.Equal("old", File.ReadAllText(user & "Old Elegant Copy/Version.txt"))
         Assert.False(File.Exists(user & "Old Elegant Copy/Older.txt"))
@@ -157,6 +162,23 @@ Public Class ProductFilesTests
         LoadProductFiles(Start(), "Learning Design Tool")
         Assert.Equal("new", File.ReadAllText(UserMaster("Learning Design Tool") & "ID/Version.txt"))
         Assert.Equal(1, UserValue("zConvert", ProductKey("Learning Design Tool")))
+    End Sub
+
+    ''' <summary>
+    ''' The start sets up Learning Design Tool's fields and folders. LeaderGuide Pro's first run,
+    ''' with a prior major, runs on them first, as when it is listed before; then Learning Design
+    ''' Tool's own first run finds no prior ID collection.
+    ''' </summary>
+    <Fact>
+    Public Sub LearningDesignToolAfterAProductWithAPriorMajorStartsItsIdCollectionFromDefault()
+        Install("Learning Design Tool")
+        Write(AppData & "/CyvoZa/LeaderGuide Pro/6.0/MASTER/Default/zLGPpref.ini", "[Pref]" & vbLf & "Borders=old")
+        SetUserValue("AppVersion", "7.1", ProductKey("Learning Design Tool"))
+        Dim addIn = Start()
+        LoadProductFiles(addIn, "LeaderGuide Pro")
+        Directory.Delete(UserMaster("Learning Design Tool"), True)
+        LoadProductFiles(addIn, "Learning Design Tool")
+        Assert.Equal("new", File.ReadAllText(UserMaster("Learning Design Tool") & "ID/Version.txt"))
     End Sub
 
     <Fact>
