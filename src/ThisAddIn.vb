@@ -157,14 +157,16 @@ Partial Public NotInheritable Class ThisAddIn
                 ProductName = myProducts(ndx)
                 ' e.g. a Major Version of 7 gives ProductMajor "7.0" and ProductPriorMajor "6.0".
                 ' A missing Major Version converts to 0, giving "0.0" and "-1.0".
-                ProductNumber = CType(regKey.OpenSubKey(ProductName).GetValue("Major Version"), Integer)
-                ProductMajor = String.Concat(ProductNumber.ToString, ".0")
-                ProductMinor = CType(regKey.OpenSubKey(ProductName).GetValue("Minor Version"), String)
-                ProductPriorMajor = String.Concat(CType(ProductNumber - 1, String), ".0")
-                ProductAddin = CStr(regKey.OpenSubKey(ProductName).GetValue("ProductAddin"))
-                LoadBehavior = CType(regKey.OpenSubKey(ProductName).GetValue("LoadBehavior"), Integer)
-                LoadMasters = CType(regKey.OpenSubKey(ProductName).GetValue("ProductMasters"), Integer)
-                ProductIcon = CType(regKey.OpenSubKey(ProductName).GetValue("ProductIcon"), String)
+                Using ProductKey As Microsoft.Win32.RegistryKey = regKey.OpenSubKey(ProductName)
+                    ProductNumber = CType(ProductKey.GetValue("Major Version"), Integer)
+                    ProductMajor = String.Concat(ProductNumber.ToString, ".0")
+                    ProductMinor = CType(ProductKey.GetValue("Minor Version"), String)
+                    ProductPriorMajor = String.Concat(CType(ProductNumber - 1, String), ".0")
+                    ProductAddin = CStr(ProductKey.GetValue("ProductAddin"))
+                    LoadBehavior = CType(ProductKey.GetValue("LoadBehavior"), Integer)
+                    LoadMasters = CType(ProductKey.GetValue("ProductMasters"), Integer)
+                    ProductIcon = CType(ProductKey.GetValue("ProductIcon"), String)
+                End Using
 
                 HKEY_CU_Prod = String.Concat(HKEY_CU, "\", ProductName)
                 ' Settings are kept per major version, e.g.
@@ -222,6 +224,7 @@ Partial Public NotInheritable Class ThisAddIn
                 End If
             End If
         Next
+        regKey.Close()
 
     End Sub
 
@@ -402,9 +405,10 @@ Partial Public NotInheritable Class ThisAddIn
                 If ProductMinor <> My.Computer.Registry.GetValue(HKEY_CU_Path, "AppVersion", Nothing) Then
                     ' The update ini uses ProductMinor as the section and the collection name as
                     ' the key, e.g. section [7.1] with Default=True. Each key decides whether that
-                    ' collection is replaced by its master copy.
+                    ' collection is replaced by its master copy; a missing key reads as "" and
+                    ' replaces nothing.
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Default")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Default & " " & My.Resources.cMsg_Copy) Then _
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Default & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         ' RenameDirectory takes a bare new name, so the backup stays inside the
@@ -418,28 +422,28 @@ Partial Public NotInheritable Class ThisAddIn
                         TransferPriorPreferences(OldPrefFile, NewPrefFile)
                     End If
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Elegant")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Elegant & " " & My.Resources.cMsg_Copy) Then _
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Elegant & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         My.Computer.FileSystem.RenameDirectory(NewPrefFilePath & My.Resources.Collection_Elegant, My.Resources.cMsg_Old & My.Resources.Collection_Elegant & " " & My.Resources.cMsg_Copy)
                         FileIO.FileSystem.CopyDirectory(String.Concat(ProductFiles, "MASTER\", My.Resources.Collection_Elegant), ElegantCollection)
                     End If
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Modern")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Modern & " " & My.Resources.cMsg_Copy) Then _
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Modern & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         My.Computer.FileSystem.RenameDirectory(NewPrefFilePath & My.Resources.Collection_Modern, My.Resources.cMsg_Old & My.Resources.Collection_Modern & " " & My.Resources.cMsg_Copy)
                         FileIO.FileSystem.CopyDirectory(String.Concat(ProductFiles, "MASTER\", My.Resources.Collection_Modern), ModernCollection)
                     End If
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Narrow")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Narrow & " " & My.Resources.cMsg_Copy) Then _
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Narrow & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         My.Computer.FileSystem.RenameDirectory(NewPrefFilePath & My.Resources.Collection_Narrow, My.Resources.cMsg_Old & My.Resources.Collection_Narrow & " " & My.Resources.cMsg_Copy)
                         FileIO.FileSystem.CopyDirectory(String.Concat(ProductFiles, "MASTER\", My.Resources.Collection_Narrow), NarrowCollection)
                     End If
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Office365Colors")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365Colors & " " & My.Resources.cMsg_Copy) Then _
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365Colors & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         My.Computer.FileSystem.RenameDirectory(NewPrefFilePath & My.Resources.Collection_Office365Colors, My.Resources.cMsg_Old & My.Resources.Collection_Office365Colors & " " & My.Resources.cMsg_Copy)
@@ -448,7 +452,7 @@ Partial Public NotInheritable Class ThisAddIn
 
                     'Added 12/11/2020
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Office365Cyan")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365Cyan & " " & My.Resources.cMsg_Copy) Then _
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365Cyan & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         My.Computer.FileSystem.RenameDirectory(NewPrefFilePath & My.Resources.Collection_Office365Cyan, My.Resources.cMsg_Old & My.Resources.Collection_Office365Cyan & " " & My.Resources.cMsg_Copy)
@@ -456,7 +460,7 @@ Partial Public NotInheritable Class ThisAddIn
                     End If
 
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Office365Grey")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365Grey & " " & My.Resources.cMsg_Copy) Then _
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365Grey & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         My.Computer.FileSystem.RenameDirectory(NewPrefFilePath & My.Resources.Collection_Office365Grey, My.Resources.cMsg_Old & My.Resources.Collection_Office365Grey & " " & My.Resources.cMsg_Copy)
@@ -464,7 +468,7 @@ Partial Public NotInheritable Class ThisAddIn
                     End If
 
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Office365LtBlue")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365LtBlue & " " & My.Resources.cMsg_Copy) Then _
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365LtBlue & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         My.Computer.FileSystem.RenameDirectory(NewPrefFilePath & My.Resources.Collection_Office365LtBlue, My.Resources.cMsg_Old & My.Resources.Collection_Office365LtBlue & " " & My.Resources.cMsg_Copy)
@@ -472,7 +476,7 @@ Partial Public NotInheritable Class ThisAddIn
                     End If
 
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Office365Mono")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365Mono & " " & My.Resources.cMsg_Copy) Then _
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365Mono & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         My.Computer.FileSystem.RenameDirectory(NewPrefFilePath & My.Resources.Collection_Office365Mono, My.Resources.cMsg_Old & My.Resources.Collection_Office365Mono & " " & My.Resources.cMsg_Copy)
@@ -480,7 +484,7 @@ Partial Public NotInheritable Class ThisAddIn
                     End If
 
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Office365Refer")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365Refer & " " & My.Resources.cMsg_Copy) Then _
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Office365Refer & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         My.Computer.FileSystem.RenameDirectory(NewPrefFilePath & My.Resources.Collection_Office365Refer, My.Resources.cMsg_Old & My.Resources.Collection_Office365Refer & " " & My.Resources.cMsg_Copy)
@@ -489,7 +493,7 @@ Partial Public NotInheritable Class ThisAddIn
 
                     'Update Support file if icons more current than those currently stored
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Support")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         Dim IconPath As String = CStr(My.Computer.Registry.GetValue(HKEY_CU_Path, "DORLETOR_MasterPath", vbNullString) & "Support")
                         Dim NewName As String = "LGPro Icons"
                         Dim OldVers As String = CStr(My.Computer.Registry.GetValue(HKEY_CU_Path, "AppVersion", vbNullString))
@@ -500,7 +504,9 @@ Partial Public NotInheritable Class ThisAddIn
                         ' Skips only the icon-file refresh; the Custom update and the AppVersion
                         ' write after the label still run.
                         If OldVers = ProductMinor Then GoTo SupportUpdated 'Do not expect to see, but possible
-                        If FileIO.FileSystem.FileExists(String.Concat(IconPath, "\LGPro Icons.xlsx")) Then
+                        ' With no AppVersion yet there is no version to name a backup by, so none
+                        ' is made and the copy below overwrites the file.
+                        If OldVers <> "" AndAlso FileIO.FileSystem.FileExists(String.Concat(IconPath, "\LGPro Icons.xlsx")) Then
                             'insure new name for old file no prior old file of same name
                             NewName &= Replace(OldVers, ".", "_") & ".xlsx"
                             ' Any older backup with that name is deleted first, because RenameFile
@@ -509,14 +515,13 @@ Partial Public NotInheritable Class ThisAddIn
                             FileIO.FileSystem.RenameFile(String.Concat(IconPath, "\LGPro Icons.xlsx"), NewName)
                         End If
                         'Copy from Master to User Store
-                        FileIO.FileSystem.CopyFile(String.Concat(ProductFiles, "MASTER\Support\LGPro Icons.xlsx"), String.Concat(IconPath, "\LGPro Icons.xlsx"))
+                        FileIO.FileSystem.CopyFile(String.Concat(ProductFiles, "MASTER\Support\LGPro Icons.xlsx"), String.Concat(IconPath, "\LGPro Icons.xlsx"), True)
                     End If
 SupportUpdated:
                     'Update all custom collections to have the most current UI files
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Custom")
                     ' Unlike the other update keys, this one is compared as text without CBool.
-                    ' Only the exact string True triggers the refresh, and a missing key does
-                    ' nothing.
+                    ' Only the exact string True triggers the refresh.
                     If CheckVersion = "True" Then
                         UpdateCustomCollections(True, NewPrefFilePath)
                     End If
@@ -549,7 +554,7 @@ SupportUpdated:
                     ' Uses its own update ini instead of ApplicationUpdate.ini, and only the
                     ' Default collection is refreshed.
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ScripterUpdate.ini"), ProductMinor, "Default")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Default & " " & My.Resources.cMsg_Copy) Then
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Default & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         End If
@@ -604,7 +609,7 @@ SupportUpdated:
 
                 If Not ProductMinor = My.Computer.Registry.GetValue(HKEY_CU_Path, "AppVersion", vbNullString) Then
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "Default")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Default & " " & My.Resources.cMsg_Copy) Then
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_Default & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         End If
@@ -615,7 +620,7 @@ SupportUpdated:
                     ' Runs after the Default refresh above, so the shared files copied into the ID
                     ' collection come from the freshly copied Default.
                     CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER", "\ApplicationUpdate.ini"), ProductMinor, "ID Collection")
-                    If CBool(CheckVersion) Then
+                    If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_ID & " " & My.Resources.cMsg_Copy) Then
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_ID & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
                         End If

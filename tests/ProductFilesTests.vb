@@ -70,6 +70,10 @@ Public Class ProductFilesTests
         Assert.Equal("7.1", UserValue("AppVersion", ProductKey("Other Tool")))
     End Sub
 
+    ''' <summary>
+    ''' The first run has no AppVersion yet, so it also takes the update, whose section names
+    ''' Support alone.
+    ''' </summary>
     <Fact>
     Public Sub LeaderGuideProFirstRunCopiesTheBuiltInsAndCarriesThePriorMajorOver()
         Dim master = Install("LeaderGuide Pro")
@@ -81,7 +85,7 @@ Public Class ProductFilesTests
         For Each folder In {"Elegant", "Modern", "Narrow", "Old Custom/UI", "Custom B"}
             Write(prior & folder & "/Prior.txt", "prior")
         Next
-        SetUserValue("AppVersion", "7.1", ProductKey("LeaderGuide Pro"))
+        Write(master & "ApplicationUpdate.ini", "[7.1]" & vbLf & "Support=True")
         LoadProductFiles(Start(), "LeaderGuide Pro")
 
         Dim user = UserMaster("LeaderGuide Pro")
@@ -96,6 +100,8 @@ Public Class ProductFilesTests
                      {Ini(prefs, "Pref", "Borders"), Ini(prefs, "Pref", "Objective"), Ini(prefs, "Pref", "IncCopyright"), Ini(prefs, "Pref", "ObjFGOnly"), Ini(prefs, "Pref", "TimeFGOnly")})
         Assert.Equal("True", Ini(user & "Custom A/UI/LGPro_RI_Vis.ini", "Content Blocks", "ClkBundle1"))
         Assert.Empty(Directory.GetFiles(user, "Prior.txt", SearchOption.AllDirectories))
+        Assert.False(Directory.Exists(user & "Old Default Copy"))
+        Assert.Equal("7.1", UserValue("AppVersion", ProductKey("LeaderGuide Pro")))
     End Sub
 
     <Fact>
