@@ -112,9 +112,11 @@ Partial Public NotInheritable Class ThisAddIn
         UserAppData = String.Concat(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData), "\")
         UserHome = String.Concat(System.Environment.GetFolderPath(System.Environment.SpecialFolder.UserProfile), "\")
 
-        If My.Computer.Registry.CurrentUser.OpenSubKey(PubRegHive) Is Nothing Then
-            My.Computer.Registry.CurrentUser.CreateSubKey(PubRegHive)
+        Dim UserKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(PubRegHive)
+        If UserKey Is Nothing Then
+            UserKey = My.Computer.Registry.CurrentUser.CreateSubKey(PubRegHive)
         End If
+        UserKey.Close()
 
         If Directory.Exists(String.Concat(UserAppData, Publisher)) = False Then
             Directory.CreateDirectory(String.Concat(UserAppData, Publisher))
