@@ -87,7 +87,7 @@ Partial Public NotInheritable Class ThisAddIn
         System.Threading.Thread.CurrentThread.CurrentUICulture = currentCulture
 
         ' Check that Add-in is listed in HKEY_LOCAL_MACHINE
-        Dim regKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("" & PubRegHive & "\Add-in Manager Word")
+        Dim regKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(PubRegHive & "\Add-in Manager Word")
         If regKey Is Nothing Then
             ' Without the HKLM key nothing is written, not even OfficeVersion.
             Exit Sub ' No Add-in information found. Exit 
@@ -589,13 +589,13 @@ SupportUpdated:
                         FileIO.FileSystem.CopyDirectory(PriorPath & My.Resources.Collection_ID,
                          String.Concat(NewPrefFilePath, My.Resources.Collection_ID))
 
-                        CollectionArray = Directory.GetFiles(String.Concat(NewPrefFilePath & My.Resources.Collection_Default))
+                        CollectionArray = Directory.GetFiles(NewPrefFilePath & My.Resources.Collection_Default)
                         For Each RecordArray As Object In CollectionArray
                             OldFileName = Path.GetFileName(CStr(RecordArray))
                             ' Only these five files are shared between Default and the ID
                             ' collection; every other file in the ID collection is left as copied.
                             If OldFileName = "LDT_Audit_Reference.docx" Or OldFileName = "QuickStart.docx" Or OldFileName = "QuickStart.pdf" Or OldFileName = "LDT_Activity_Content_Blocks.ini" Or OldFileName = "LDT_Instructional_Content_Activities.txt" Then
-                                FullPath = Path.Combine(String.Concat(NewPrefFilePath & My.Resources.Collection_ID), OldFileName)
+                                FullPath = Path.Combine(NewPrefFilePath & My.Resources.Collection_ID, OldFileName)
                                 ' The third argument 1 converts to True, so a file of the same
                                 ' name already in the ID collection is overwritten.
                                 File.Copy(CStr(RecordArray), FullPath, 1)
@@ -604,7 +604,7 @@ SupportUpdated:
                     Else
                         ' When no prior version is found, the ID collection starts as a full copy
                         ' of Default.
-                        FileIO.FileSystem.CopyDirectory(String.Concat(NewPrefFilePath & My.Resources.Collection_Default),
+                        FileIO.FileSystem.CopyDirectory(NewPrefFilePath & My.Resources.Collection_Default,
                          String.Concat(NewPrefFilePath, My.Resources.Collection_ID))
                     End If
                 End If
@@ -621,7 +621,7 @@ SupportUpdated:
 
                     ' Runs after the Default refresh above, so the shared files copied into the ID
                     ' collection come from the freshly copied Default.
-                    CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER", "\ApplicationUpdate.ini"), ProductMinor, "ID Collection")
+                    CheckVersion = wApp.System.PrivateProfileString(String.Concat(ProductFiles, "MASTER\ApplicationUpdate.ini"), ProductMinor, "ID Collection")
                     If CheckVersion <> "" AndAlso CBool(CheckVersion) Then
                         If Directory.Exists(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_ID & " " & My.Resources.cMsg_Copy) Then
                             FileIO.FileSystem.DeleteDirectory(NewPrefFilePath & My.Resources.cMsg_Old & My.Resources.Collection_ID & " " & My.Resources.cMsg_Copy, FileIO.DeleteDirectoryOption.DeleteAllContents)
@@ -629,14 +629,14 @@ SupportUpdated:
                         ' The ID collection is copied to its backup, not renamed, so the live
                         ' folder stays in place. Only the five shared files below are then
                         ' overwritten from Default.
-                        FileIO.FileSystem.CopyDirectory(String.Concat(NewPrefFilePath & My.Resources.Collection_ID),
+                        FileIO.FileSystem.CopyDirectory(NewPrefFilePath & My.Resources.Collection_ID,
                          String.Concat(NewPrefFilePath, My.Resources.cMsg_Old & My.Resources.Collection_ID & " " & My.Resources.cMsg_Copy))
 
-                        CollectionArray = Directory.GetFiles(String.Concat(NewPrefFilePath & My.Resources.Collection_Default))
+                        CollectionArray = Directory.GetFiles(NewPrefFilePath & My.Resources.Collection_Default)
                         For Each RecordArray As Object In CollectionArray
                             OldFileName = Path.GetFileName(CStr(RecordArray))
                             If OldFileName = "LDT_Audit_Reference.docx" Or OldFileName = "QuickStart.docx" Or OldFileName = "QuickStart.pdf" Or OldFileName = "LDT_Activity_Content_Blocks.ini" Or OldFileName = "LDT_Instructional_Content_Activities.txt" Then
-                                FullPath = Path.Combine(String.Concat(NewPrefFilePath & My.Resources.Collection_ID), OldFileName)
+                                FullPath = Path.Combine(NewPrefFilePath & My.Resources.Collection_ID, OldFileName)
                                 File.Copy(CStr(RecordArray), FullPath, 1)
                             End If
                         Next
@@ -742,7 +742,7 @@ SupportUpdated:
                                 ' Only the top level of UI is walked; subfolders such as MY and
                                 ' Temp are not patched.
                                 For Each foundFile As String In My.Computer.FileSystem.
-                                    GetFiles(String.Concat(MastersPath & FolderName & "\" & "UI" & "\"))
+                                    GetFiles(MastersPath & FolderName & "\" & "UI" & "\")
                                     FileName = My.Computer.FileSystem.GetName(foundFile)
                                     'Purpose to update nested routine and replacement code (above) with added elements
                                     ' in a subsequent update of the application.
@@ -1032,7 +1032,7 @@ SupportUpdated:
             For Ndx = 1 To RecCnt
                 ' The index is padded to two digits: 1 gives "01", so the key is Pic01Style; 27
                 ' gives "27"; 100 would give "100".
-                TheString = Format((Ndx), "00")
+                TheString = Format(Ndx, "00")
                 TheStyleName = .PrivateProfileString(CollName, GrpName, "Pic" & TheString & "Style")
                 TheBlockName = .PrivateProfileString(CollName, GrpName, "Pic" & TheString & "Name")
                 TheStyleFile = .PrivateProfileString(CollName, GrpName, "Pic" & TheString & "File")
@@ -1062,28 +1062,28 @@ Bail:
         With wApp.System
             RecCnt = .PrivateProfileString(CollName, "ILT Blocks", "Count")
             For Ndx = 1 To RecCnt
-                TheString = Format((Ndx), "00")
+                TheString = Format(Ndx, "00")
                 StyleString = .PrivateProfileString(CollName, "ILT Blocks", "Pic" & TheString & "Style")
                 StyleFile = .PrivateProfileString(ListPath, "Content Blocks", StyleString)
                 If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "ILT Blocks", "Pic" & TheString & "File") = StyleFile
             Next
             RecCnt = .PrivateProfileString(CollName, "Custom Blocks", "Count")
             For Ndx = 1 To RecCnt
-                TheString = Format((Ndx), "00")
+                TheString = Format(Ndx, "00")
                 StyleString = .PrivateProfileString(CollName, "Custom Blocks", "Pic" & TheString & "Style")
                 StyleFile = .PrivateProfileString(ListPath, "Content Blocks", StyleString)
                 If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "Custom Blocks", "Pic" & TheString & "File") = StyleFile
             Next
             RecCnt = .PrivateProfileString(CollName, "Other Blocks", "Count")
             For Ndx = 1 To RecCnt
-                TheString = Format((Ndx), "00")
+                TheString = Format(Ndx, "00")
                 StyleString = .PrivateProfileString(CollName, "Other Blocks", "Pic" & TheString & "Style")
                 StyleFile = .PrivateProfileString(ListPath, "Content Blocks", StyleString)
                 If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "Other Blocks", "Pic" & TheString & "File") = StyleFile
             Next
             RecCnt = .PrivateProfileString(CollName, "Module Page Blocks", "Count")
             For Ndx = 1 To RecCnt
-                TheString = Format((Ndx), "00")
+                TheString = Format(Ndx, "00")
                 StyleString = .PrivateProfileString(CollName, "Module Page Blocks", "Pic" & TheString & "Style")
                 StyleFile = .PrivateProfileString(ListPath, "Content Blocks", StyleString)
                 If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "Module Page Blocks", "Pic" & TheString & "File") = StyleFile
