@@ -268,7 +268,7 @@ Partial Public NotInheritable Class ThisAddIn
         Dim FullPath As String = String.Empty
         Dim NewPrefFile As String = String.Empty
         Dim OldPrefFile As String = String.Empty
-        Dim CollectionArray As Array = Nothing
+        Dim DefaultFiles As String() = Nothing
         ' With errors skipped, a failed copy leaves that target missing and execution continues
         ' with the next step.
         On Error Resume Next
@@ -589,16 +589,16 @@ SupportUpdated:
                         FileIO.FileSystem.CopyDirectory(PriorPath & My.Resources.Collection_ID,
                          String.Concat(NewPrefFilePath, My.Resources.Collection_ID))
 
-                        CollectionArray = Directory.GetFiles(NewPrefFilePath & My.Resources.Collection_Default)
-                        For Each RecordArray As Object In CollectionArray
-                            OldFileName = Path.GetFileName(CStr(RecordArray))
+                        DefaultFiles = Directory.GetFiles(NewPrefFilePath & My.Resources.Collection_Default)
+                        For Each DefaultFile As String In DefaultFiles
+                            OldFileName = Path.GetFileName(DefaultFile)
                             ' Only these five files are shared between Default and the ID
                             ' collection; every other file in the ID collection is left as copied.
                             If OldFileName = "LDT_Audit_Reference.docx" Or OldFileName = "QuickStart.docx" Or OldFileName = "QuickStart.pdf" Or OldFileName = "LDT_Activity_Content_Blocks.ini" Or OldFileName = "LDT_Instructional_Content_Activities.txt" Then
                                 FullPath = Path.Combine(NewPrefFilePath & My.Resources.Collection_ID, OldFileName)
-                                ' The third argument 1 converts to True, so a file of the same
-                                ' name already in the ID collection is overwritten.
-                                File.Copy(CStr(RecordArray), FullPath, 1)
+                                ' A file of the same name already in the ID collection is
+                                ' overwritten.
+                                File.Copy(DefaultFile, FullPath, True)
                             End If
                         Next
                     Else
@@ -632,12 +632,12 @@ SupportUpdated:
                         FileIO.FileSystem.CopyDirectory(NewPrefFilePath & My.Resources.Collection_ID,
                          String.Concat(NewPrefFilePath, My.Resources.cMsg_Old & My.Resources.Collection_ID & " " & My.Resources.cMsg_Copy))
 
-                        CollectionArray = Directory.GetFiles(NewPrefFilePath & My.Resources.Collection_Default)
-                        For Each RecordArray As Object In CollectionArray
-                            OldFileName = Path.GetFileName(CStr(RecordArray))
+                        DefaultFiles = Directory.GetFiles(NewPrefFilePath & My.Resources.Collection_Default)
+                        For Each DefaultFile As String In DefaultFiles
+                            OldFileName = Path.GetFileName(DefaultFile)
                             If OldFileName = "LDT_Audit_Reference.docx" Or OldFileName = "QuickStart.docx" Or OldFileName = "QuickStart.pdf" Or OldFileName = "LDT_Activity_Content_Blocks.ini" Or OldFileName = "LDT_Instructional_Content_Activities.txt" Then
                                 FullPath = Path.Combine(NewPrefFilePath & My.Resources.Collection_ID, OldFileName)
-                                File.Copy(CStr(RecordArray), FullPath, 1)
+                                File.Copy(DefaultFile, FullPath, True)
                             End If
                         Next
                     End If
