@@ -1023,7 +1023,7 @@ SupportUpdated:
     ''' keeping whatever was added so far. A Count of 0 adds nothing.
     ''' </summary>
     Private Function LoadStyleArray(ByRef CollName As String, ByRef GrpName As String) As Boolean
-        Dim TheString, TheStyleName, TheBlockName, TheStyleFile, Clicked As String
+        Dim PicNumber, TheStyleName, TheBlockName, TheStyleFile, Clicked As String
         Dim RecCnt As Integer
         Dim Ndx As Integer
         On Error GoTo Bail
@@ -1032,11 +1032,11 @@ SupportUpdated:
             For Ndx = 1 To RecCnt
                 ' The index is padded to two digits: 1 gives "01", so the key is Pic01Style; 27
                 ' gives "27"; 100 would give "100".
-                TheString = Format(Ndx, "00")
-                TheStyleName = .PrivateProfileString(CollName, GrpName, "Pic" & TheString & "Style")
-                TheBlockName = .PrivateProfileString(CollName, GrpName, "Pic" & TheString & "Name")
-                TheStyleFile = .PrivateProfileString(CollName, GrpName, "Pic" & TheString & "File")
-                Clicked = .PrivateProfileString(CollName, GrpName, "Pic" & TheString & "Clik")
+                PicNumber = Format(Ndx, "00")
+                TheStyleName = .PrivateProfileString(CollName, GrpName, "Pic" & PicNumber & "Style")
+                TheBlockName = .PrivateProfileString(CollName, GrpName, "Pic" & PicNumber & "Name")
+                TheStyleFile = .PrivateProfileString(CollName, GrpName, "Pic" & PicNumber & "File")
+                Clicked = .PrivateProfileString(CollName, GrpName, "Pic" & PicNumber & "Clik")
                 StyleArray.Add(TheBlockName & "," & TheStyleName & "," & TheStyleFile & "," & Clicked)
             Next
         End With
@@ -1054,7 +1054,7 @@ Bail:
     ''' non-numeric Count raises to the caller.
     ''' </summary>
     Private Function UpdateCBini(ByRef CollName As String) As Boolean
-        Dim TheString, StyleString, StyleFile As String
+        Dim PicNumber, StyleString, StyleFile As String
         ' e.g. "...\UI\LGPro_CB.ini" becomes "...\UI\LGPro_BI_Img.ini".
         Dim ListPath As String = Replace(CollName, "LGPro_CB.ini", "LGPro_BI_Img.ini")
         Dim RecCnt As Integer
@@ -1062,31 +1062,31 @@ Bail:
         With wApp.System
             RecCnt = .PrivateProfileString(CollName, "ILT Blocks", "Count")
             For Ndx = 1 To RecCnt
-                TheString = Format(Ndx, "00")
-                StyleString = .PrivateProfileString(CollName, "ILT Blocks", "Pic" & TheString & "Style")
+                PicNumber = Format(Ndx, "00")
+                StyleString = .PrivateProfileString(CollName, "ILT Blocks", "Pic" & PicNumber & "Style")
                 StyleFile = .PrivateProfileString(ListPath, "Content Blocks", StyleString)
-                If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "ILT Blocks", "Pic" & TheString & "File") = StyleFile
+                If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "ILT Blocks", "Pic" & PicNumber & "File") = StyleFile
             Next
             RecCnt = .PrivateProfileString(CollName, "Custom Blocks", "Count")
             For Ndx = 1 To RecCnt
-                TheString = Format(Ndx, "00")
-                StyleString = .PrivateProfileString(CollName, "Custom Blocks", "Pic" & TheString & "Style")
+                PicNumber = Format(Ndx, "00")
+                StyleString = .PrivateProfileString(CollName, "Custom Blocks", "Pic" & PicNumber & "Style")
                 StyleFile = .PrivateProfileString(ListPath, "Content Blocks", StyleString)
-                If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "Custom Blocks", "Pic" & TheString & "File") = StyleFile
+                If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "Custom Blocks", "Pic" & PicNumber & "File") = StyleFile
             Next
             RecCnt = .PrivateProfileString(CollName, "Other Blocks", "Count")
             For Ndx = 1 To RecCnt
-                TheString = Format(Ndx, "00")
-                StyleString = .PrivateProfileString(CollName, "Other Blocks", "Pic" & TheString & "Style")
+                PicNumber = Format(Ndx, "00")
+                StyleString = .PrivateProfileString(CollName, "Other Blocks", "Pic" & PicNumber & "Style")
                 StyleFile = .PrivateProfileString(ListPath, "Content Blocks", StyleString)
-                If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "Other Blocks", "Pic" & TheString & "File") = StyleFile
+                If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "Other Blocks", "Pic" & PicNumber & "File") = StyleFile
             Next
             RecCnt = .PrivateProfileString(CollName, "Module Page Blocks", "Count")
             For Ndx = 1 To RecCnt
-                TheString = Format(Ndx, "00")
-                StyleString = .PrivateProfileString(CollName, "Module Page Blocks", "Pic" & TheString & "Style")
+                PicNumber = Format(Ndx, "00")
+                StyleString = .PrivateProfileString(CollName, "Module Page Blocks", "Pic" & PicNumber & "Style")
                 StyleFile = .PrivateProfileString(ListPath, "Content Blocks", StyleString)
-                If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "Module Page Blocks", "Pic" & TheString & "File") = StyleFile
+                If Not String.IsNullOrEmpty(StyleFile) Then .PrivateProfileString(CollName, "Module Page Blocks", "Pic" & PicNumber & "File") = StyleFile
             Next
         End With
         Return True
