@@ -769,12 +769,12 @@ SupportUpdated:
     ''' Word's PrivateProfileString, which creates a missing section or key. Repeating the call
     ''' gives the same result. Always returns True.
     ''' </summary>
-    Private Function UpdateINI(ByRef MastersPath As String, ByRef folderName As String, ByRef foundFile As String, ByRef NewValue As String) As Boolean
+    Private Function UpdateINI(ByRef MastersPath As String, ByRef folderName As String, ByRef foundFile As String, ByRef fileName As String) As Boolean
         Dim TempValue As String = Nothing
 
 
         'Specific code added to accommodate LGPro version 7.x.x.x
-        Select Case NewValue
+        Select Case fileName
             Case "LGPro_CB.ini"
                 'Add new keys to [Controls] section
                 '       [ILT Blocks] 25-27
@@ -866,9 +866,9 @@ SupportUpdated:
             ' the Default folder, so it never copies onto itself.
             Case "LGPro_MY_Script_Icons.ini"
                 FileIO.FileSystem.CopyFile(String.Concat(MastersPath,
-                     My.Resources.Collection_Default, "\" & "UI" & "\", NewValue),
+                     My.Resources.Collection_Default, "\" & "UI" & "\", fileName),
                      String.Concat(MastersPath, folderName, "\" & "UI" & "\",
-                     NewValue), True)
+                     fileName), True)
             Case "LGPro_RI_Img.ini"
                 'Using values for recd in styletable containing style for autonum field, if future updates find other
                 ' values contained in this file other than the first 6 to be incorrect, then change
